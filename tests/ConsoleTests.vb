@@ -2,7 +2,7 @@
 
 Public Class ConsoleTests
     ' 20 Bytes ab 0000h: ein voller und ein kurzer Record
-    Shared ReadOnly TestHex As String() = {":10000000000102030405060708090A0B0C0D0E0F78", ":0400100041424344EE", ":00000001FF"}
+    Public Shared ReadOnly TestHex As String() = {":10000000000102030405060708090A0B0C0D0E0F78", ":0400100041424344E2", ":00000001FF"}
 
     <Fact>
     Public Sub NoArgumentsShowsSyntax()
