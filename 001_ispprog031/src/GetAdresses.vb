@@ -4,12 +4,13 @@
 Public Class GetAdresses
 
     Private Sub GetAdresses_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim mcutyp As String = Atmel_ISP.getmcutyp()
         Dim endadresse As String = "0000"
         'letzte Flash-Adresse des erkannten Controllers
-        If Atmel_ISP.getmcutyp() = "69" Then endadresse = "1FFF"
-        If Atmel_ISP.getmcutyp() = "23" Then endadresse = "07FF"
-        If Atmel_ISP.getmcutyp() = "43" Then endadresse = "0FFF"
-        If Atmel_ISP.getmcutyp() = "73" Then endadresse = "2FFF"
+        If mcutyp = "69" Then endadresse = "1FFF"
+        If mcutyp = "23" Then endadresse = "07FF"
+        If mcutyp = "43" Then endadresse = "0FFF"
+        If mcutyp = "73" Then endadresse = "2FFF"
         StartBox.Text = "0000"
         EndBox.Text = endadresse
     End Sub
