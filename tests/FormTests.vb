@@ -36,10 +36,13 @@ Public Class FormTests
         Return lines.Skip(lines.Length - n).ToArray()
     End Function
 
-    Sub ReadRange(startadr As String, endadr As String)
+    Function OpenAddressDialog() As GetAdresses
         Isp.BufferActiveButton.PerformClick()
         Isp.Adressbutton.PerformClick()
-        Dim dialog As GetAdresses = Application.OpenForms.OfType(Of GetAdresses)().Single()
+        Return Application.OpenForms.OfType(Of GetAdresses)().Single()
+    End Function
+
+    Sub ReadRange(dialog As GetAdresses, startadr As String, endadr As String)
         dialog.StartBox.Text = startadr
         dialog.EndBox.Text = endadr
         dialog.OKButton.PerformClick()
@@ -133,12 +136,10 @@ Public Class FormTests
     <Fact>
     Public Sub AddressDialogThenReadDumpsThatRange()
         Ui.Run(Sub()
-                   Isp.BufferActiveButton.PerformClick()
-                   Isp.Adressbutton.PerformClick()
-                   Dim dialog As GetAdresses = Application.OpenForms.OfType(Of GetAdresses)().Single()
+                   Dim dialog As GetAdresses = OpenAddressDialog()
                    Assert.Equal({"0000", "07FF"}, {dialog.StartBox.Text, dialog.EndBox.Text})
                    Assert.False(Isp.Adressbutton.Enabled)
-                   ReadRange("0000", "001F")
+                   ReadRange(dialog, "0000", "001F")
                    Assert.True(Isp.Adressbutton.Enabled)
                    Assert.EndsWith("0000: 000102030405060708090A0B0C0D0E0F    ................" & vbCrLf & "0010: 41424344FFFFFFFFFFFFFFFFFFFFFFFF" & vbCrLf, Isp.BufferBox.Text)
                End Sub)
@@ -148,7 +149,7 @@ Public Class FormTests
     Public Sub SaveWritesTheReadAsIntelHex()
         Dim saved As String = Path.Combine(adapter.Folder, "out.hex")
         Ui.Run(Sub()
-                   ReadRange("0000", "001F")
+                   ReadRange(OpenAddressDialog(), "0000", "001F")
                    Answer(AddressOf Isp.writehexfilebutton.PerformClick, {"Save"}, saved)
                End Sub)
         Assert.Equal({ConsoleTests.TestHex(0), ":1000100041424344FFFFFFFFFFFFFFFFFFFFFFFFE2", ":00000001FF"}, File.ReadAllLines(saved))
@@ -172,7 +173,7 @@ Public Class FormTests
                    Assert.Equal("Dateifehler: Keine Uploaddatei geladen", Answer(AddressOf Isp.FlashButton.PerformClick, {"OK"})(0))
                    Isp.BufferActiveButton.PerformClick()
                    Assert.Contains("Bufferspeicher leer:  Es wurde noch kein MC gelesen", Answer(AddressOf Isp.writehexfilebutton.PerformClick, {"OK"})(0))
-                   Assert.Contains("Endadresse ist kleiner als Anfangsadresse", Answer(Sub() ReadRange("0010", "0000"), {"OK"})(0))
+                   Assert.Contains("Endadresse ist kleiner als Anfangsadresse", Answer(Sub() ReadRange(OpenAddressDialog(), "0010", "0000"), {"OK"})(0))
                End Sub)
     End Sub
 End Class
