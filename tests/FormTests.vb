@@ -18,6 +18,8 @@ Public Class FormTests
     End Property
 
     Public Sub New()
+        ' Mono's file dialogs start in the desktop folder and refuse a typed name where it does not exist.
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         adapter.Console("com5 wr test.hex")
         Environment.CurrentDirectory = adapter.Folder
         Ui.Run(Sub()
