@@ -44,11 +44,18 @@ Public Class Adapter
     ''' <summary>Runs the console program here as its users do; returns what it printed.</summary>
     Public Function Console(args As String, Optional ByRef exitcode As Integer = 0) As String
         Dim p As Process = Start("ISPconsole3c1.exe", args)
-        Dim output As String = p.StandardOutput.ReadToEnd()
+        Dim output As Threading.Tasks.Task(Of String) = p.StandardOutput.ReadToEndAsync()
+        ' Ein hängendes Programm lässt den Test scheitern, statt ihn anzuhalten.
+        If Not p.WaitForExit(60000) Then p.Kill()
         p.WaitForExit()
         exitcode = p.ExitCode
-        Return output
+        Return output.Result
     End Function
+
+    ''' <summary>Hält den Adapter an: er nimmt Zeichen an und antwortet nicht mehr.</summary>
+    Public Sub Pause()
+        Process.Start("kill", "-STOP " & proc.Id).WaitForExit()
+    End Sub
 
     Public Function WriteFile(name As String, ParamArray lines As String()) As String
         File.WriteAllLines(Path.Combine(Folder, name), lines)

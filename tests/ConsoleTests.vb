@@ -24,6 +24,10 @@ Public Class ConsoleTests
         Using a As New Adapter("99")
             Assert.Contains("Gefundener Controller: --- keine ---", a.Console("com5 id"))
         End Using
+        Using a As New Adapter
+            a.Pause()
+            Assert.Contains("Fehler in RS-232: COM Port nicht verbunden oder nicht vorhanden", a.Console("com5 id"))
+        End Using
     End Sub
 
     <Fact>
@@ -39,12 +43,21 @@ Public Class ConsoleTests
     Public Sub WrFlashesAndVerifies()
         Using a As New Adapter("23")
             Dim rc As Integer = -1
-            Dim output As String = a.Console("com5 wr " & a.WriteFile("test.hex", TestHex) & " +V", rc)
+            Dim output As String = a.Console("com5 wr " & a.WriteFile("test.hex", TestHex(0), "", TestHex(1), TestHex(2)) & " +V", rc)
             Assert.Contains("Geflashte Bytes      :  20", output)
             Assert.Contains("Verify OK", output)
             Assert.Equal(0, rc)
             Assert.Contains("6 geschrieben 0000-0013: 000102030405060708090A0B0C0D0E0F41424344 abgewiesen 0", a.Received)
         End Using
+        ' falsche Prüfsumme; Record ohne seine Datenbytes
+        For Each broken As String In {":0400100041424344E3", ":03000300FA"}
+            Using a As New Adapter("23")
+                Dim rc As Integer = -1
+                Assert.Contains("Controller nicht geflasht", a.Console("com5 wr " & a.WriteFile("broken.hex", TestHex(0), broken, TestHex(2)) & " +V", rc))
+                Assert.Equal(1, rc)
+                Assert.DoesNotContain("1 Chip gelöscht", a.Received)
+            End Using
+        Next
     End Sub
 
     <Fact>

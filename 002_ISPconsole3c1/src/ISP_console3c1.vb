@@ -172,10 +172,10 @@ Abbruch:
         Dim asciistring As String = ""
 
         check1 = 0
-        If (s.Substring(0, 1)) = ":" Then
+        If s.StartsWith(":") Then
             ' A record is ":" followed by hex pairs, and the last pair is the checksum. anzbytes
             ' therefore counts the length, two address bytes, the type and the data. Example: 17
-            ' characters give 7 bytes, 3 of them data. A blank line throws at the Substring above.
+            ' characters give 7 bytes, 3 of them data. A blank line is passed over.
             anzbytes = (s.Length - 3) / 2
 
             ' The first four bytes (i 0 to 3) are the length, address high, address low and type,
@@ -208,7 +208,7 @@ Abbruch:
                 rechcheck = dez2hex(check1 + 1)
             End If
             If rechcheck <> s.Substring(anzbytes * 2 + 1, 2) Then
-                ' fehlercode is only set here, and nothing in this module resets it.
+                ' fehlercode stops flashen before the chip is erased.
                 fehlercode = 1
             End If
 
@@ -217,8 +217,8 @@ Abbruch:
     End Sub
     ''' <summary>
     ''' Works in two passes over the file: a check pass, then a pass that fills binarray. Erasing
-    ''' and writing the chip happen in the Finally block, so they run even when the second read pass
-    ''' throws.
+    ''' and writing the chip happen in the Finally block, which skips them when fehlercode tells of
+    ''' a checksum error, a record the second pass could not read, or a file without data bytes.
     ''' </summary>
     Private Sub flashen()
         'Funktion:  liest aktuelle INTEL-HEX-Datei aus aktfilename und übergibt die Daten an den 
@@ -308,7 +308,7 @@ Abbruch:
                     tp = 0
                     flashfehler = 0
                     Do While Not s1 Is Nothing And readingdone = False
-                        If s1.Substring(0, 1) = ":" Then
+                        If s1.StartsWith(":") Then
                             If s1.Substring(7, 2) = "00" Then
                                 'ermittle Wort-Nummer
                                 'Datensätze mit Recordtyp 00 enthalten die Flashdaten...
@@ -338,7 +338,7 @@ Abbruch:
                                     End If
                                 Next adrlow_i
                             Else
-                                If s1.Substring(7, 2) = "00" Then 'Datenende erreicht
+                                If s1.Substring(7, 2) = "01" Then 'Datenende erreicht
                                     readingdone = True 'beendet Leseloop
                                 End If
                             End If
@@ -353,8 +353,11 @@ Abbruch:
             End If
         Catch e As Exception
             writeln("Fehler " & e.Message)
+            fehlercode = 1
         Finally
             If Not binary Is Nothing Then binary.Close()
+            If highestadress = 0 Then fehlercode = 1 'keine Datenbytes, nichts zu flashen
+            If fehlercode <> 0 Then GoTo Dateifehler
 
             ' After the loop, highestadress is one past the last data byte written, and the
             ' decrement turns it into the last address to program. Example: a single 16-byte
@@ -484,6 +487,7 @@ Abbruch:
                 serialPort1.Write(rs232_string.ToCharArray, 0, 1)
             End If
 
+Dateifehler:
         End Try
 
     End Sub
@@ -642,16 +646,20 @@ Abbruch:
         progressbar1.maximum = maxcodesize * 2 ' *2 da 2 bytes pro Codewort
         progressbar1.value = 1
         progressbar1.showscala()
-        ' This loop has no timeout of its own, because BytesToRead does not use ReadTimeout. It
-        ' ends only once maxcodesize * 2 characters are queued, two hex characters per flash byte.
-        ' Example: an AT89S2051 has 2048 bytes, so the loop waits for 4096 characters.
+        ' BytesToRead does not use ReadTimeout, so the loop throws itself when no character
+        ' arrives for ReadTimeout ms. It ends once maxcodesize * 2 characters are queued, two hex
+        ' characters per flash byte. Example: an AT89S2051 has 2048 bytes, so the loop waits for
+        ' 4096 characters.
+        Dim empfangszeit As Long = Date.Now.Ticks
         Do While cpucodeanz < maxcodesize * 2
 
+            If serialPort1.BytesToRead() > cpucodeanz Then empfangszeit = Date.Now.Ticks
             cpucodeanz = serialPort1.BytesToRead()
             If cpucodeanz > 0 Then
                 progressbar1.value = cpucodeanz
                 progressbar1.showvalue()
             End If
+            If Date.Now.Ticks - empfangszeit > serialPort1.ReadTimeout * 10000 Then Throw New TimeoutException()
 
         Loop
 
@@ -740,15 +748,17 @@ Abbruch:
         progressbar1.minimum = 1
         progressbar1.maximum = (highestadress + 1) * 2 ' *2 da 2 bytes pro Codewort
         progressbar1.value = 1
-        ' This is the same wait as in readcontroller and it has no exit until (highestadress + 1)
-        ' * 2 characters are queued. highestadress must therefore still hold the value flashen
-        ' left in the same run.
+        ' This is the same wait as in readcontroller, for (highestadress + 1) * 2 characters.
+        ' highestadress must therefore still hold the value flashen left in the same run.
+        Dim empfangszeit As Long = Date.Now.Ticks
         Do While cpucodeanz < (highestadress + 1) * 2
+            If serialPort1.BytesToRead() > cpucodeanz Then empfangszeit = Date.Now.Ticks
             cpucodeanz = serialPort1.BytesToRead()
             If cpucodeanz > 0 Then
                 progressbar1.value = cpucodeanz
                 progressbar1.showvalue()
             End If
+            If Date.Now.Ticks - empfangszeit > serialPort1.ReadTimeout * 10000 Then Throw New TimeoutException()
         Loop
 
         serialPort1.Read(chararray, 0, cpucodeanz)
@@ -980,6 +990,7 @@ Abbruch:
         ' as 24576 hex characters.
         serialPort1.ReadBufferSize = 65536
         serialPort1.BaudRate = 115200
+        serialPort1.ReadTimeout = 1000 'sonst wartet ReadChar ohne Ende, wenn kein Programmer antwortet
         serialPort1.PortName = param(0).ToUpper
         serialPort1.Open()
 
@@ -1025,6 +1036,11 @@ Abbruch:
             writeln("Hex-Datei            : " & aktfilename)
             If param(1).ToUpper = "WR" Then
                 flashen()
+                If fehlercode <> 0 Then
+                    writeln("Hex-Datei fehlerhaft oder ohne Daten: Controller nicht geflasht")
+                    serialPort1.Close()
+                    Return 1
+                End If
                 If checkverify = True Then
                     write(vbCrLf & "Verify")
                     readcontroller_verifymode()
