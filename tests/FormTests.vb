@@ -10,6 +10,7 @@ Public Class FormTests
 
     ReadOnly adapter As New Adapter("23")
     ReadOnly hexfile As String = Path.Combine(adapter.Folder, adapter.WriteFile("test.hex", ConsoleTests.TestHex))
+    Shared ReadOnly Rs232Fehler As String = "RS-232: Fehler in RS-232:  COM Port nicht verbunden oder nicht vorhanden" & Environment.NewLine
 
     Shared ReadOnly Property Isp As Atmel_ISP
         Get
@@ -61,6 +62,10 @@ Public Class FormTests
                    Assert.Equal(" nicht verbunden", Isp.ComStatus.Text)
                    Assert.False(Isp.SerialPort1.IsOpen)
                    Assert.True(Isp.Bd_Button.Enabled)
+                   Isp.COM5ToolStripMenuItem.PerformClick()
+                   Assert.Equal(Rs232Fehler, Answer(AddressOf Isp.COM7ToolStripMenuItem.PerformClick, {"OK"})(0))
+                   Assert.Equal(" nicht verbunden", Isp.ComStatus.Text)
+                   Assert.True(Isp.Bd_Button.Enabled)
                End Sub)
     End Sub
 
@@ -83,6 +88,8 @@ Public Class FormTests
     Public Sub McuCheckShowsTheChip()
         Ui.Run(Sub() Isp.mcucheck.PerformClick())
         Ui.Run(Sub() Assert.Equal("AT89S2051", Isp.RealMCUTyp.Text))
+        adapter.Pause()
+        Ui.Run(Sub() Assert.Equal(Rs232Fehler, Answer(AddressOf Isp.mcucheck.PerformClick, {"OK"})(0)))
     End Sub
 
     <Fact>
@@ -96,7 +103,7 @@ Public Class FormTests
 
     <Fact>
     Public Sub FlashWritesAndVerifies()
-        File.WriteAllLines(hexfile, {":03000000758055B3", ":00000001FF"})
+        File.WriteAllLines(hexfile, {":03000000758055B3", "", ":00000001FF"})
         Ui.Run(Sub()
                    Answer(AddressOf Isp.FileButton.PerformClick, {"Open"}, hexfile)
                    Isp.FlashButton.PerformClick()
@@ -104,6 +111,21 @@ Public Class FormTests
                    Assert.Contains("Verify ... OK" & vbCrLf, Isp.HexBytes.Text)
                End Sub)
         Assert.Contains("6 geschrieben 0000-0002: 758055 abgewiesen 0", adapter.Received)
+        ' falsche Prüfsumme; Record ohne seine Datenbytes
+        Dim before As String = adapter.Received
+        File.WriteAllLines(hexfile, {":03000000758055B4", ":00000001FF"})
+        Ui.Run(Sub()
+                   Answer(AddressOf Isp.FileButton.PerformClick, {"Open"}, hexfile)
+                   Isp.FlashButton.PerformClick()
+                   Assert.Contains("Datei fehlerhaft: MCU nicht geflasht", Isp.HexBytes.Text)
+               End Sub)
+        File.WriteAllLines(hexfile, {":03000000758055B3", ":03000300FA", ":00000001FF"})
+        Ui.Run(Sub()
+                   Answer(AddressOf Isp.FileButton.PerformClick, {"Open"}, hexfile)
+                   Assert.StartsWith(": Fehler ", Answer(AddressOf Isp.FlashButton.PerformClick, {"OK"})(0))
+                   Assert.Contains("Datei fehlerhaft: MCU nicht geflasht", Isp.HexBytes.Text)
+               End Sub)
+        Assert.DoesNotContain("1 Chip gelöscht", adapter.Received.Substring(before.Length))
     End Sub
 
     <Fact>
@@ -118,7 +140,7 @@ Public Class FormTests
     Public Sub TestIspWritesTheTestProgramWithTheBoxByte()
         Dim boxes As List(Of String) = Nothing
         Ui.Run(Sub()
-                   Isp.BoxTestBye.Text = "a5"
+                   Isp.BoxTestBye.Text = "1a5"
                    boxes = Answer(AddressOf Isp.Startbutton.PerformClick, {"Yes", "OK"})
                End Sub)
         Assert.Contains("6 geschrieben 0000-0004: 7580A580FE abgewiesen 0", adapter.Received)
@@ -144,6 +166,8 @@ Public Class FormTests
                    ReadRange(dialog, "0000", "001F")
                    Assert.True(Isp.Adressbutton.Enabled)
                    Assert.EndsWith("0000: 000102030405060708090A0B0C0D0E0F    ................" & vbCrLf & "0010: 41424344FFFFFFFFFFFFFFFFFFFFFFFF" & vbCrLf, Isp.BufferBox.Text)
+                   ' 32769 Bytes sind mehr Zeichen, als der Empfangspuffer fasst.
+                   Assert.Equal("RS-232: Fehler in RS-232:  Zeitüberschreitung beim Lesen" & Environment.NewLine, Answer(Sub() ReadRange(OpenAddressDialog(), "0000", "8000"), {"OK"})(0))
                End Sub)
     End Sub
 
@@ -176,6 +200,10 @@ Public Class FormTests
                    Isp.BufferActiveButton.PerformClick()
                    Assert.Contains("Bufferspeicher leer:  Es wurde noch kein MC gelesen", Answer(AddressOf Isp.writehexfilebutton.PerformClick, {"OK"})(0))
                    Assert.Contains("Endadresse ist kleiner als Anfangsadresse", Answer(Sub() ReadRange(OpenAddressDialog(), "0010", "0000"), {"OK"})(0))
+                   Isp.TrennenToolStripMenuItem.PerformClick()
+                   Isp.StatusActiveButton.PerformClick()
+                   Assert.Equal(Rs232Fehler, Answer(AddressOf Isp.FlashButton.PerformClick, {"OK"})(0))
+                   Assert.Equal(Rs232Fehler, Answer(AddressOf Isp.ClearButton.PerformClick, {"No", "OK"})(1))
                End Sub)
     End Sub
 End Class

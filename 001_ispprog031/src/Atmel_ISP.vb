@@ -98,84 +98,134 @@ Public Class Atmel_ISP
     Private Sub ComStatus_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
     End Sub
     Private Sub Com10ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Com10ToolStripMenuItem.Click
-        ' PortName cannot change while the port is open, so it is closed first. Open throws if the
-        ' port does not exist, and nothing here catches that.
+        ' PortName cannot change while the port is open, so it is closed first. If Open throws
+        ' because the port does not exist, the port stays disconnected and the error is shown.
+        On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM10 - " & baudstring & " Baud - 8 Bit - Parity none"
         SerialPort1.PortName = "COM10"      ' serialport im frame1 anwählen
         SerialPort1.Open()
         Bd_Button.Enabled = False
+        Exit Sub
+fehler:
+        TrennenToolStripMenuItem_Click(sender, e)
+        StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
     Private Sub Com9ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Com9ToolStripMenuItem.Click
+        On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM9 - " & baudstring & " Baud - 8 Bit - Parity none"
         SerialPort1.PortName = "COM9"      ' serialport im frame1 anwählen
         SerialPort1.Open()
         Bd_Button.Enabled = False
+        Exit Sub
+fehler:
+        TrennenToolStripMenuItem_Click(sender, e)
+        StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
     Private Sub COM8ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM8ToolStripMenuItem.Click
+        On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM8 - " & baudstring & " Baud - 8 Bit - Parity none"
         SerialPort1.PortName = "COM8"      ' serialport im frame1 anwählen
         SerialPort1.Open()
         Bd_Button.Enabled = False
+        Exit Sub
+fehler:
+        TrennenToolStripMenuItem_Click(sender, e)
+        StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
     Private Sub COM7ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM7ToolStripMenuItem.Click
+        On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM7 - " & baudstring & " Baud - 8 Bit - Parity none"
         SerialPort1.PortName = "COM7"      ' serialport im frame1 anwählen
         SerialPort1.Open()
         Bd_Button.Enabled = False
+        Exit Sub
+fehler:
+        TrennenToolStripMenuItem_Click(sender, e)
+        StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
     Private Sub COM6ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM6ToolStripMenuItem.Click
+        On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM6 - " & baudstring & " Baud - 8 Bit - Parity none"
         SerialPort1.PortName = "COM6"      ' serialport im frame1 anwählen
         SerialPort1.Open()
         Bd_Button.Enabled = False
+        Exit Sub
+fehler:
+        TrennenToolStripMenuItem_Click(sender, e)
+        StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
     Private Sub COM5ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM5ToolStripMenuItem.Click
+        On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM5 - " & baudstring & " Baud - 8 Bit - Parity none"
         SerialPort1.PortName = "COM5"      ' serialport im frame1 anwählen
         SerialPort1.Open()
         Bd_Button.Enabled = False
+        Exit Sub
+fehler:
+        TrennenToolStripMenuItem_Click(sender, e)
+        StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
     Private Sub COM4ToolStripMenuItem_Click_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles COM4ToolStripMenuItem.Click
+        On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM4 - " & baudstring & " Baud - 8 Bit - Parity none"
         SerialPort1.PortName = "COM4"      ' serialport im frame1 anwählen
         SerialPort1.Open()
         Bd_Button.Enabled = False
+        Exit Sub
+fehler:
+        TrennenToolStripMenuItem_Click(sender, e)
+        StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
     Private Sub COM3ToolStripMenuItem_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM3ToolStripMenuItem.Click
+        On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM3 - " & baudstring & " Baud - 8 Bit - Parity none"
         SerialPort1.PortName = "COM3"      ' serialport im frame1 anwählen
         SerialPort1.Open()
         Bd_Button.Enabled = False
+        Exit Sub
+fehler:
+        TrennenToolStripMenuItem_Click(sender, e)
+        StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
     Private Sub COM2ToolStripMenuItem_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM2ToolStripMenuItem.Click
+        On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM2 - " & baudstring & " Baud - 8 Bit - Parity none"
         SerialPort1.PortName = "COM2"      ' serialport im frame1 anwählen
         SerialPort1.Open()
         Bd_Button.Enabled = False
+        Exit Sub
+fehler:
+        TrennenToolStripMenuItem_Click(sender, e)
+        StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
     Private Sub COM1ToolStripMenuItem_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM1ToolStripMenuItem.Click
+        On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM1 - " & baudstring & " Baud - 8 Bit - Parity none"
         SerialPort1.PortName = "COM1"      ' serialport im frame1 anwählen
         SerialPort1.Open()
         Bd_Button.Enabled = False
+        Exit Sub
+fehler:
+        TrennenToolStripMenuItem_Click(sender, e)
+        StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
     Private Sub TrennenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrennenToolStripMenuItem.Click
@@ -202,13 +252,13 @@ Public Class Atmel_ISP
     ''' <summary>
     ''' Sends "a", the same byte PwrStatus sends for relay off, and clears the emulation mark to
     ''' match. Each action starts with this, and PwrStatus restores the user's relay choice
-    ''' afterwards.
+    ''' afterwards. Both send nothing while no port is open, so the action can report that.
     ''' </summary>
     Private Sub SetEmuFlashmode()
         Dim rs_wert As String
         ICEemulation.Checked = False
         rs_wert = "a"
-        SerialPort1.Write(rs_wert.ToCharArray, 0, 1)
+        If (SerialPort1.IsOpen) Then SerialPort1.Write(rs_wert.ToCharArray, 0, 1)
         delay(90)
     End Sub
 
@@ -386,9 +436,8 @@ fehler:
     End Sub
 
     ''' <summary>
-    ''' Parses one Intel HEX line. Lines not starting with ":" are ignored, and each line must hold
-    ''' at least one character. When visable is True it also appends a formatted row to
-    ''' fensterinhalt and HexBytes.
+    ''' Parses one Intel HEX line. Lines not starting with ":", empty ones included, are ignored.
+    ''' When visable is True it also appends a formatted row to fensterinhalt and HexBytes.
     ''' </summary>
     Private Sub SeparateString(ByVal s As String, ByVal visable As Boolean)
         Dim hexstr As String = ""
@@ -402,7 +451,7 @@ fehler:
         Dim laenge As Integer
 
         b2 = 0
-        If (s.Substring(0, 1) = ":") Then
+        If (s.StartsWith(":")) Then
             ' Number of bytes before the checksum: the line minus ":" and two checksum characters,
             ' halved.
             laenge = CInt((s.Length - 3) / 2)
@@ -448,7 +497,7 @@ fehler:
             If (visable = True) Then
                 fensterinhalt = fensterinhalt & " " & checkstr & " | " & s_ascii & Chr(13) & Chr(10)
             End If
-            ' A mismatch only sets fehlercode; nothing here clears it again.
+            ' A mismatch only sets fehlercode; flashen clears it before its check pass.
             If (checkstr <> (s.Substring(laenge * 2 + 1, 2))) Then
                 fehlercode = 1
             End If
@@ -517,7 +566,7 @@ fehler:     ' fehlerbehandlung
 
     ''' <summary>
     ''' Builds Intel HEX text from chararray, which holds two hex characters per byte, starting at
-    ''' readstartadress. It writes 16-byte type 00 records and an end record.
+    ''' bufferstartadr. It writes 16-byte type 00 records and an end record.
     ''' </summary>
     Private Sub writehexfile()
         Dim hexstring As String = ""
@@ -543,7 +592,7 @@ fehler:     ' fehlerbehandlung
         zeilencheck = ""
 
         adresszaehler = 0
-        adresse = readstartadress
+        adresse = bufferstartadr
         baseadr = adresse
 
         zeilenstart = Hex(adresse)
@@ -727,11 +776,19 @@ fehler:     ' fehlerbehandlung
         ProgressBar1.ForeColor = Color.Green
 
         ' Waits until every character is buffered. ReadTimeout does not apply to this polling, so
-        ' the loop ends only when the full count has arrived.
+        ' the loop gives up itself when no character arrives for ReadTimeout ms.
+        Dim empfangszeit As Long = DateTime.Now.Ticks
         Do While (wert1 < (i * 2))     ' puffer füllen mit daten: 2 zeichen pro byte
+            If (SerialPort1.BytesToRead > wert1) Then empfangszeit = DateTime.Now.Ticks
             wert1 = SerialPort1.BytesToRead
             If (wert1 > 0) Then
                 ProgressBar1.Value = wert1
+            End If
+            If ((DateTime.Now.Ticks - empfangszeit) > (SerialPort1.ReadTimeout * 10000)) Then
+                SerialPort1.DiscardInBuffer()
+                bufferempty = True
+                StatusMeldung("Fehler in RS-232:", "Zeitüberschreitung beim Lesen", "RS-232")
+                Exit Sub
             End If
         Loop
         SerialPort1.Read(chararray, 0, wert1)
@@ -857,10 +914,17 @@ fehler:     ' fehlerbehandlung
         ProgressBar1.ForeColor = Color.Green
 
 
+        Dim empfangszeit As Long = DateTime.Now.Ticks
         Do While (wert1 < ((highestadress + 1) * 2))
+            If (SerialPort1.BytesToRead > wert1) Then empfangszeit = DateTime.Now.Ticks
             wert1 = SerialPort1.BytesToRead
             If (wert1 > 0) Then
                 ProgressBar1.Value = wert1
+            End If
+            If ((DateTime.Now.Ticks - empfangszeit) > (SerialPort1.ReadTimeout * 10000)) Then
+                SerialPort1.DiscardInBuffer()
+                StatusMeldung("Fehler in RS-232:", "Zeitüberschreitung beim Lesen", "RS-232")
+                Exit Sub
             End If
         Loop
 
@@ -887,6 +951,9 @@ fehler:     ' fehlerbehandlung
         End If
         ProgressBar1.ForeColor = Color.Blue
         ProgressBar1.Value = 1
+        ' chararray now holds 0..highestadress, which is what a save writes.
+        bufferstartadr = 0
+        bufferlength = highestadress
         bufferempty = False
         SerialPort1.DiscardInBuffer()
     End Sub
@@ -946,12 +1013,13 @@ fehler:     ' fehlerbehandlung
         ' datei binarray schreiben
 
         Try
-            ' First pass only re-counts anzHexBytes, which sizes the progress bar; nothing is
-            ' displayed.
+            ' First pass only re-counts anzHexBytes, which sizes the progress bar, and checks the
+            ' checksums into fehlercode; nothing is displayed.
             If (aktfilename <> "") Then
                 Using sr As IO.StreamReader = IO.File.OpenText(aktfilename)
                     Dim s As String = sr.ReadLine
                     anzHexBytes = 0
+                    fehlercode = 0
                     Do While Not s Is Nothing
                         SeparateString(s, False)
                         s = sr.ReadLine
@@ -960,6 +1028,9 @@ fehler:     ' fehlerbehandlung
                     sr.Close()
                 End Using
             End If
+        Catch ex As Exception
+            MessageBox.Show("Fehler " & ex.Message)
+            Exit Sub
         Finally
         End Try
 
@@ -979,14 +1050,14 @@ fehler:     ' fehlerbehandlung
 
                     SerialPort1.ReceivedBytesThreshold = 10
                     SerialPort1.ReadTimeout = 2500
-                    AddHexText("Datenbytes gesamt: " & Str(anzHexBytes + 1))
+                    AddHexText("Datenbytes gesamt: " & Str(anzHexBytes))
 
                     Dim s As String = sr.ReadLine
                     datei_bearbeitet = 0
                     PageAdress = 0
 
                     Do While (Not s Is Nothing) And (readfehler = True)
-                        If (s.Substring(0, 1) = ":") Then                           ' wenn in 1. spalte ein ":" dann code, ansonsten davor zeichen
+                        If (s.StartsWith(":")) Then                           ' wenn in 1. spalte ein ":" dann code, ansonsten davor zeichen
                             ' Only type 00 (data) records fill binarray; other record types are
                             ' passed over.
                             If (s.Substring(7, 2) = "00") Then
@@ -1020,7 +1091,7 @@ fehler:     ' fehlerbehandlung
                                     End If
                                 Next
                             Else
-                                If (s.Substring(7, 2) = "00") Then
+                                If (s.Substring(7, 2) = "01") Then
                                     readfehler = False
                                 End If
                             End If
@@ -1036,11 +1107,17 @@ fehler:     ' fehlerbehandlung
             End If
         Catch ex As Exception
             MessageBox.Show("Fehler " & ex.Message)
+            fehlercode = 1
         Finally
             If reader IsNot Nothing Then
                 reader.Close()
             End If
             scrolltobottom()
+            ' A checksum or record error in the file leaves the chip untouched.
+            If (fehlercode <> 0) Then
+                AddHexText("Datei fehlerhaft: MCU nicht geflasht")
+                GoTo dateifehler
+            End If
 
             ' highestadress is one past the last written address here; this makes it the last
             ' address. Example: a record writing 0010..0013 leaves 0014, which becomes 0013.
@@ -1078,8 +1155,7 @@ fehler:     ' fehlerbehandlung
             AddHexText("-------------------------------------------")
             HexBytes.Text = (HexBytes.Text & "lösche MCU ")
 
-            ' Everything from here runs inside Finally, so erasing and flashing also run after a
-            ' file error was reported above.
+            ' Everything from here runs inside Finally; after a file error it is skipped above.
             zeit = CDec(DateAndTime.Timer)
 
             ' Command "1" erases the chip. The three DTime_hi waits give about 249 ms before data
@@ -1212,6 +1288,7 @@ fehler:     ' fehlerbehandlung
 
             End If
 
+dateifehler:
         End Try
         delay(DTime_hi)       ' flash ende
         delay(DTime_hi)
@@ -1287,6 +1364,8 @@ fehler:     ' fehlerbehandlung
         ' 32768-byte dump of two characters each.
         SerialPort1.ReadBufferSize = 65536
         SerialPort1.BaudRate = 115200
+        ' Without it ReadChar waits forever when no adapter answers the first identification.
+        SerialPort1.ReadTimeout = 1000
         bufferempty = True
 
     End Sub
@@ -1325,10 +1404,9 @@ fehler:
         Dim Antwort As System.Windows.Forms.DialogResult
         Dim rs_wert As String
 
+        On Error GoTo fehler
         Antwort = MessageBox.Show(strMessage, strHeading, MessageButton)
         If Antwort = Windows.Forms.DialogResult.Yes Then
-
-            On Error GoTo fehler
 
             SetEmuFlashmode()  '4 PowerOn /6 Pagemode
 
@@ -1352,9 +1430,9 @@ fehler:
     Private Sub BoxTestBye_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BoxTestBye.TextChanged
         Dim bvalbyte As Byte
         If (BoxTestBye.Text <> "") Then
-            ' Val stops at the first non-hex character. Input above FF makes CByte throw, and the
-            ' result is normalised, e.g. "a" becomes "0A".
-            bvalbyte = CByte(Val("&H" + BoxTestBye.Text))
+            ' Val stops at the first non-hex character. Input above FF keeps its low byte, e.g.
+            ' "1A5" gives "A5", and the result is normalised, e.g. "a" becomes "0A".
+            bvalbyte = CByte(Val("&H" + BoxTestBye.Text) And 255)
             ByeTestProg = dez2hex(bvalbyte)
         End If
     End Sub
@@ -1494,12 +1572,12 @@ fehler:
         If (relais_pwr = True) Then
             ICEemulation.Checked = True
             rs_wert = "e"
-            SerialPort1.Write(rs_wert.ToCharArray, 0, 1)
+            If (SerialPort1.IsOpen) Then SerialPort1.Write(rs_wert.ToCharArray, 0, 1)
             delay(90)
         Else
             ICEemulation.Checked = False
             rs_wert = "a"
-            SerialPort1.Write(rs_wert.ToCharArray, 0, 1)
+            If (SerialPort1.IsOpen) Then SerialPort1.Write(rs_wert.ToCharArray, 0, 1)
             delay(90)
         End If
 
