@@ -56,12 +56,7 @@ Public Class Atmel_ISP
     Public Function dez2hex(ByVal hexw As Byte) As String
         Dim i As Byte = 0                 'Hilfsvariable
         Dim htext As Char                 'Ausgabe-Zeichen
-        Dim htext2 As String              'Ausgabe-String
         Dim htext3 As String = ""         'Endstring
-
-        htext = ""
-
-
 
         i = CByte(Int(hexw / 16))
         If (i > 9) Then
@@ -81,8 +76,7 @@ Public Class Atmel_ISP
 
 
         htext3 = htext3 + htext
-        htext2 = (htext3)
-        Return htext2
+        Return htext3
     End Function
 
     Public Sub StatusMeldung(ByVal s As String, ByVal s2 As String, ByVal Boxnam As String)
@@ -246,7 +240,7 @@ fehler:
         startzeit = aktzeit.Ticks
         Do
             aktzeit = DateTime.Now
-        Loop Until (aktzeit.Ticks - startzeit) > (w * 10000)
+        Loop Until (aktzeit.Ticks - startzeit) > (w * TimeSpan.TicksPerMillisecond)
     End Sub
 
     ''' <summary>
@@ -269,7 +263,6 @@ fehler:
     Private Sub GetAktController()
         Dim rs_wert As String
         Dim rs_retval As String
-        Dim i As Integer = 0
         Dim rs_retval2 As Char
 
         RealMCUTyp.Text = "--- keine ---"
@@ -316,17 +309,15 @@ fehler:
     ''' buffered are checked, and each must be "O".
     ''' </summary>
     Private Sub WriteTestISP()
-        Dim isptestadr As String = "758080FE"
+        Dim isptestprog As String = "758080FE"
         Dim rs_byte As Byte, hexbyte As Byte
         Dim puff As Char
         Dim i As Integer
         Dim fehler As Integer
 
 
-        Dim hexstring As String = ""
         Dim rs_wert As String
 
-        hexbyte = 0
         hexbyte = 0
         rs_byte = 0
         fehler = 0
@@ -334,7 +325,7 @@ fehler:
 
         ' The test byte, two hex characters, goes between the first and the last four characters
         ' of the program string.
-        isptestadr = isptestadr.Insert(4, ByeTestProg)
+        isptestprog = isptestprog.Insert(4, ByeTestProg)
 
 
 
@@ -378,10 +369,10 @@ fehler:
         SerialPort1.Write(rs_wert.ToCharArray, 0, 1)
 
         'senden der Bytes
-        For hexbyte = 0 To (isptestadr.Length - 1)
+        For hexbyte = 0 To (isptestprog.Length - 1)
 
             ' hexbyte is a Byte, so the program string must stay under 256 characters.
-            puff = isptestadr.Substring(hexbyte, 1)
+            puff = isptestprog.Substring(hexbyte, 1)
             delay(2)
             SerialPort1.Write(puff)
             i = SerialPort1.BytesToRead
@@ -408,8 +399,8 @@ fehler:
         Exit Sub
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Startbutton.Click
-        Dim strMessage As String = "Ein evtl. bestehendes Programm im Controller wird überschrieben" & Chr(10) & Chr(13) & "Wollen Sie das wirklich?"
+    Private Sub Startbutton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Startbutton.Click
+        Dim strMessage As String = "Ein evtl. bestehendes Programm im Controller wird überschrieben" & vbLf & vbCr & "Wollen Sie das wirklich?"
         Dim strHeading As String = "Warnung"
         Dim MessageButton As System.Windows.Forms.MessageBoxButtons = System.Windows.Forms.MessageBoxButtons.YesNo
         Dim Antwort As System.Windows.Forms.DialogResult
@@ -444,13 +435,11 @@ fehler:
         Dim s_ascii As String = ""
 
         Dim i_byte As Integer
-        Dim b2 As Integer
         Dim checksumm As Byte = 0
         Dim checkstr As String
         Dim j As Integer
         Dim laenge As Integer
 
-        b2 = 0
         If (s.StartsWith(":")) Then
             ' Number of bytes before the checksum: the line minus ":" and two checksum characters,
             ' halved.
@@ -471,8 +460,7 @@ fehler:
                     End If
                 End If
 
-                b2 = checksumm
-                checksumm = CByte((i_byte + b2) And 255)
+                checksumm = CByte((i_byte + checksumm) And 255)
                 If (visable = True) Then
                     fensterinhalt = (fensterinhalt & hexstr)
                 End If
@@ -487,7 +475,7 @@ fehler:
             ' Checksum is the two's complement of the byte sum modulo 256. Example:
             ' ":020000000102FB" sums to 05, Not gives FA, +1 gives FB. A sum of 0 gives 255 after
             ' Not, and the +1 would overflow a Byte, hence "00".
-            checksumm = CByte(Not checksumm)
+            checksumm = Not checksumm
             If (checksumm = 255) Then
                 checkstr = "00"
             Else
@@ -495,7 +483,7 @@ fehler:
             End If
 
             If (visable = True) Then
-                fensterinhalt = fensterinhalt & " " & checkstr & " | " & s_ascii & Chr(13) & Chr(10)
+                fensterinhalt = fensterinhalt & " " & checkstr & " | " & s_ascii & vbCrLf
             End If
             ' A mismatch only sets fehlercode; flashen clears it before its check pass.
             If (checkstr <> (s.Substring(laenge * 2 + 1, 2))) Then
@@ -515,7 +503,7 @@ fehler:
 
 
     Private Sub AddHexText(ByVal s As String)
-        HexBytes.Text = (HexBytes.Text & s & Chr(13) & Chr(10))
+        HexBytes.Text = (HexBytes.Text & s & vbCrLf)
         scrolltobottom()
     End Sub
 
@@ -525,7 +513,7 @@ fehler:
     End Sub
 
     Private Sub AddBufferText(ByVal s As String)
-        BufferBox.Text = (BufferBox.Text & s & Chr(13) & Chr(10))
+        BufferBox.Text = (BufferBox.Text & s & vbCrLf)
     End Sub
 
     Private Sub AddBufferLine(ByVal s As String)
@@ -569,8 +557,6 @@ fehler:     ' fehlerbehandlung
     ''' bufferstartadr. It writes 16-byte type 00 records and an end record.
     ''' </summary>
     Private Sub writehexfile()
-        Dim hexstring As String = ""
-        Dim puff1 As String
         Dim puff2 As String
         Dim adresszaehler As Integer
         Dim adresse As Integer
@@ -578,10 +564,9 @@ fehler:     ' fehlerbehandlung
 
         Dim baseadr As Integer
 
-        Dim wert1 As Integer, wert2 As Integer
+        Dim wert2 As Integer
         Dim zeilenstart As String
         Dim zeilenstring As String = ""
-        Dim oldchecksumm As Byte = 0
         Dim zeilenzaeler As String
         Dim zeilencheck As String
         Dim tmp As Integer
@@ -607,8 +592,7 @@ fehler:     ' fehlerbehandlung
 
             zeilencheck = zeilencheck & chararray(tmp) & chararray(tmp + 1)
             wert2 = CInt(Val("&h" & chararray(tmp) & chararray(tmp + 1)))
-            oldchecksumm = hbyte
-            hbyte = CByte((wert2 + oldchecksumm) And 255)
+            hbyte = CByte((wert2 + hbyte) And 255)
             adresszaehler += 1
             adresse += 1
             If (adresszaehler = 16) Then
@@ -617,21 +601,20 @@ fehler:     ' fehlerbehandlung
                     zeilenzaeler = "0" & zeilenzaeler
                 Loop
 
-                oldchecksumm = hbyte
                 ' The record checksum covers the count, both address bytes and the data; type 00
                 ' adds nothing. Example: start 0100 gives 10 + 01 + 00 + data sum, then two's
                 ' complement.
-                hbyte = CByte((adresszaehler + (baseadr \ 256) + (baseadr And 255) + oldchecksumm) And 255)  ' check summe
+                hbyte = CByte((adresszaehler + (baseadr \ 256) + (baseadr And 255) + hbyte) And 255)  ' check summe
                 baseadr = adresse
 
-                hbyte = CByte(Not hbyte) ' check summe not
+                hbyte = Not hbyte ' check summe not
                 If (hbyte = 255) Then
                     puff2 = "00"
                 Else
                     puff2 = dez2hex(CByte(hbyte + 1))
                 End If
                 ' Record layout: ":" count address "00" data checksum, ending in CR LF.
-                zeilenstring = ":" & zeilenzaeler & zeilenstart & "00" & zeilencheck & puff2 & Chr(13) & Chr(10)
+                zeilenstring = ":" & zeilenzaeler & zeilenstart & "00" & zeilencheck & puff2 & vbCrLf
 
                 intelhexstring = intelhexstring + zeilenstring
                 zeilenstring = ""
@@ -655,30 +638,22 @@ fehler:     ' fehlerbehandlung
             Do While (zeilenzaeler.Length < 2)
                 zeilenzaeler = "0" & zeilenzaeler
             Loop
-            oldchecksumm = hbyte
-            hbyte = CByte((adresszaehler + (baseadr \ 256) + (baseadr And 255) + oldchecksumm) And 255)  ' check summe
-            hbyte = CByte(Not hbyte) ' check summe not
+            hbyte = CByte((adresszaehler + (baseadr \ 256) + (baseadr And 255) + hbyte) And 255)  ' check summe
+            hbyte = Not hbyte ' check summe not
             If (hbyte = 255) Then
                 puff2 = "00"
             Else
                 puff2 = dez2hex(CByte(hbyte + 1))
             End If
-            zeilenstring = ":" & zeilenzaeler & zeilenstart & "00" & zeilencheck & puff2 & Chr(13) & Chr(10)
+            zeilenstring = ":" & zeilenzaeler & zeilenstart & "00" & zeilencheck & puff2 & vbCrLf
 
             intelhexstring = intelhexstring + zeilenstring
 
         End If
 
         ' Standard Intel HEX end-of-file record.
-        intelhexstring = intelhexstring + ":00000001FF" & Chr(13) & Chr(10)
+        intelhexstring = intelhexstring + ":00000001FF" & vbCrLf
         BufferBox.Text = intelhexstring
-        hbyte = CByte((wert2 + oldchecksumm) And 255)
-
-        If (hbyte = 255) Then
-            puff2 = "00"
-        Else
-            puff2 = dez2hex(CByte(hbyte + 1))
-        End If
 
     End Sub
 
@@ -689,9 +664,8 @@ fehler:     ' fehlerbehandlung
     ''' bytes does not fit.
     ''' </summary>
     Private Sub readcontroller()
-        Dim hexstring, puff1 As String
+        Dim puff1 As String
         Dim wert1, wert2, i, adresszaehler As Integer
-        Dim adresse As Integer
         Dim rs_wert As String
 
         BufferBox.Text = ""
@@ -718,7 +692,7 @@ fehler:     ' fehlerbehandlung
         AddBufferText("MCU         : " & RealMCUTyp.Text)
         AddBufferText("Startadresse: " & startadrr & "h")
         AddBufferText("Endadresse  : " & endadr & "h")
-        AddBufferText(Chr(13) & Chr(10) & "Lese Microcontroller... ")
+        AddBufferText(vbCrLf & "Lese Microcontroller... ")
         BufferBox.Update()
 
         If (IsComPortOpen() = False) Then Exit Sub
@@ -784,7 +758,7 @@ fehler:     ' fehlerbehandlung
             If (wert1 > 0) Then
                 ProgressBar1.Value = wert1
             End If
-            If ((DateTime.Now.Ticks - empfangszeit) > (SerialPort1.ReadTimeout * 10000)) Then
+            If ((DateTime.Now.Ticks - empfangszeit) > (SerialPort1.ReadTimeout * TimeSpan.TicksPerMillisecond)) Then
                 SerialPort1.DiscardInBuffer()
                 bufferempty = True
                 StatusMeldung("Fehler in RS-232:", "Zeitüberschreitung beim Lesen", "RS-232")
@@ -794,9 +768,9 @@ fehler:     ' fehlerbehandlung
         SerialPort1.Read(chararray, 0, wert1)
         adresszaehler = readstartadress
 
-        pufferstring = "Adr   Code-Data                           Ascii" & Chr(13) & Chr(10)
+        pufferstring = "Adr   Code-Data                           Ascii" & vbCrLf
         pufferstring = pufferstring & "----------------------------------------------------------"
-        pufferstring = pufferstring & Chr(13) & Chr(10) & gethexword(adresszaehler) & ": "
+        pufferstring = pufferstring & vbCrLf & gethexword(adresszaehler) & ": "
         ' The bound wert1 - 1 is evaluated once, so reusing wert1 in the inner loop does not
         ' change the number of passes.
         For i = 0 To wert1 - 1
@@ -819,7 +793,7 @@ fehler:     ' fehlerbehandlung
 
                 adresszaehler = adresszaehler + 16
 
-                pufferstring = pufferstring & "    " & puff1 & Chr(13) & Chr(10) & gethexword(adresszaehler) & ": "
+                pufferstring = pufferstring & "    " & puff1 & vbCrLf & gethexword(adresszaehler) & ": "
             End If
 
 
@@ -847,8 +821,7 @@ fehler:     ' fehlerbehandlung
     ''' local fehlercode hides the field of the same name.
     ''' </summary>
     Private Sub readcontroller_verifymode()
-        Dim hexstring, puff1 As String
-        Dim wert1, wert2, i As Integer
+        Dim wert1 As Integer
         Dim adresszaehler As Integer
         Dim adresse As Integer
         Dim rs_wert As String
@@ -921,7 +894,7 @@ fehler:     ' fehlerbehandlung
             If (wert1 > 0) Then
                 ProgressBar1.Value = wert1
             End If
-            If ((DateTime.Now.Ticks - empfangszeit) > (SerialPort1.ReadTimeout * 10000)) Then
+            If ((DateTime.Now.Ticks - empfangszeit) > (SerialPort1.ReadTimeout * TimeSpan.TicksPerMillisecond)) Then
                 SerialPort1.DiscardInBuffer()
                 StatusMeldung("Fehler in RS-232:", "Zeitüberschreitung beim Lesen", "RS-232")
                 Exit Sub
@@ -962,7 +935,7 @@ fehler:     ' fehlerbehandlung
         Dim zeit As Decimal
         Dim wert1, i1 As Integer
         Dim wert2 As Byte
-        Dim wert3 As Integer    ' cherrycounter
+        Dim bytesgeflasht As Integer
         Dim datenlaenge As Integer
         Dim hexchar1 As Char
         Dim hexchar2 As Char
@@ -970,19 +943,14 @@ fehler:     ' fehlerbehandlung
         Dim datei_bearbeitet As Integer = 0
         Dim reader As IO.Stream = Nothing
         Dim portstr As String
-        Dim readfehler As Boolean = True
-        Dim datalength As Integer = 11
+        Dim weiterlesen As Boolean = True
         Dim PageAdress As Integer
         Dim rs_wert As String
         Dim flashfehler As Integer
-        Dim aktzeitsec As Double
         Dim flashzeit As String
-        Dim code As Integer
         Dim flasheflag As Boolean
         flashfehler = 0
         datei_bearbeitet = 0
-        aktzeitsec = 0
-        code = 0
 
         If (IsComPortOpen() = False) Then Exit Sub
         GetAktController()
@@ -1056,13 +1024,13 @@ fehler:     ' fehlerbehandlung
                     datei_bearbeitet = 0
                     PageAdress = 0
 
-                    Do While (Not s Is Nothing) And (readfehler = True)
+                    Do While (Not s Is Nothing) And (weiterlesen = True)
                         If (s.StartsWith(":")) Then                           ' wenn in 1. spalte ein ":" dann code, ansonsten davor zeichen
                             ' Only type 00 (data) records fill binarray; other record types are
                             ' passed over.
                             If (s.Substring(7, 2) = "00") Then
                                 wert1 = CInt("&h" + s.Substring(1, 2))       ' Datenlänge aus 2 ersten Zeichen holen und in wert1 speichern
-                                datenlaenge = CInt(wert1 - 1)
+                                datenlaenge = wert1 - 1
                                 wert1 = CInt("&h" + s.Substring(3, 2))     ' adress output High Byte  byte1
                                 PageAdress = wert1
                                 PageAdress = PageAdress * 256
@@ -1081,7 +1049,7 @@ fehler:     ' fehlerbehandlung
                                     wert1 = CInt("&h" & hexchar1 & hexchar2)
                                     ' The record address is high byte then low byte, so PageAdress
                                     ' = hi * 256 + lo.
-                                    binarray(CInt(PageAdress)) = CByte(wert1)   ' pufferspeicher beschicken
+                                    binarray(PageAdress) = CByte(wert1)   ' pufferspeicher beschicken
                                     PageAdress = PageAdress + 1
 
                                     ' Tracks the highest end address over all records, in any
@@ -1092,7 +1060,7 @@ fehler:     ' fehlerbehandlung
                                 Next
                             Else
                                 If (s.Substring(7, 2) = "01") Then
-                                    readfehler = False
+                                    weiterlesen = False
                                 End If
                             End If
                         End If
@@ -1133,7 +1101,7 @@ fehler:     ' fehlerbehandlung
 
                 For i1 = 0 To highestadress
                     If ((i1 Mod 16 = 0) And (i1 > 0)) Then
-                        headline = headline + Chr(13) & Chr(10)
+                        headline = headline + vbCrLf
                         headline = headline + dez2hex(CByte(Math.Truncate(i1 / 256))) + dez2hex(CByte(i1 And 255)) + " "
                     End If
                     headline = headline + dez2hex(binarray(i1)) + " "
@@ -1225,9 +1193,9 @@ fehler:     ' fehlerbehandlung
                 End If
 
                 hexchar1 = dez2hex(binarray(datei_bearbeitet)).Substring(0, 1)
-                SerialPort1.Write((hexchar1))
+                SerialPort1.Write(hexchar1)
                 hexchar1 = dez2hex(binarray(datei_bearbeitet)).Substring(1, 1)
-                SerialPort1.Write((hexchar1))
+                SerialPort1.Write(hexchar1)
                 SerialPort1.DiscardOutBuffer()
                 ' One reply character per byte. Only "E" counts as an error; any other character
                 ' is accepted.
@@ -1235,7 +1203,7 @@ fehler:     ' fehlerbehandlung
                 If (Chr(wert1) = "E") Then
                     flashfehler += 1
                 End If
-                wert3 = wert3 + 1
+                bytesgeflasht = bytesgeflasht + 1
                 ProgressBar1.PerformStep()
 
             Next
@@ -1251,7 +1219,7 @@ fehler:     ' fehlerbehandlung
                 AddHexText("Fehler gesamt     : " & Str(flashfehler))
 
             End If
-            AddHexText("Geflashte Bytes   : " & Str(wert3))
+            AddHexText("Geflashte Bytes   : " & Str(bytesgeflasht))
             ProgressBar1.Value = 1
 
             ' Elapsed seconds rounded to hundredths, e.g. 3.456 becomes 3.46.
@@ -1322,7 +1290,7 @@ dateifehler:
 
                         AktDatNam.Text = "Aktuelle Datei: " & aktfilename
                         ' Header for the rows SeparateString appends during this load.
-                        fensterinhalt = "L  ADR  T  HEX-Bytes " & Chr(13) & Chr(10)
+                        fensterinhalt = "L  ADR  T  HEX-Bytes " & vbCrLf
 
                         Dim s As String = sr.ReadLine
                         ' Reset per file so the total covers only this file's data bytes.
@@ -1398,7 +1366,7 @@ fehler:
 
 
     Private Sub ClearButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearButton.Click
-        Dim strMessage As String = "Ein evtl. bestehendes Programm im Controller wird gelöscht" & Chr(10) & Chr(13) & "Wollen Sie das wirklich?"
+        Dim strMessage As String = "Ein evtl. bestehendes Programm im Controller wird gelöscht" & vbLf & vbCr & "Wollen Sie das wirklich?"
         Dim strHeading As String = "Warnung"
         Dim MessageButton As System.Windows.Forms.MessageBoxButtons = System.Windows.Forms.MessageBoxButtons.YesNo
         Dim Antwort As System.Windows.Forms.DialogResult
@@ -1475,9 +1443,7 @@ fehler:
     ''' Two-character ID from the last GetAktController; "00" before the first query.
     ''' </summary>
     Public Function getmcutyp() As String
-        Dim rs_wert As String
-        rs_wert = mcutyp
-        Return (rs_wert)
+        Return mcutyp
     End Function
     Public Sub setreadstartadress(ByVal i As Integer)
         readstartadress = i
@@ -1541,8 +1507,8 @@ fehler:
             writehexfile()
             ' False overwrites the file instead of appending.
             My.Computer.FileSystem.WriteAllText(newFilename, intelhexstring, False)
-            BufferBox.Text = "Intel HEX-Format" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & intelhexstring _
-            & Chr(13) & Chr(10) & "Hex-Datei schreiben beendet..."
+            BufferBox.Text = "Intel HEX-Format" & vbCrLf & vbCrLf & intelhexstring _
+            & vbCrLf & "Hex-Datei schreiben beendet..."
 
         End If
     End Sub
