@@ -60,12 +60,7 @@ Module ISP_console3c1
 
     '---------------------------------------
     Public Function GetCommandLineArgs() As String()
-        Dim splitChar As String = Chr(32)
-        Dim parameterArray As String()
-        Dim cmdzeil As String = Command() 'Kommandozeile
-        parameterArray = cmdzeil.Split(splitChar.ToCharArray)
-
-        Return parameterArray
+        Return cmdzeil.Split(" "c)
     End Function
 
     Private Sub writeln(ByVal s As Object)
@@ -83,7 +78,6 @@ Module ISP_console3c1
         Dim highbyte As Byte = 0
         Dim c As Char = Chr(0)
         Dim hexstring As String = ""
-        Dim ret As String
 
         highbyte = Int(hexw / 16) 'highbyte ermitteln
         If highbyte > 9 Then
@@ -92,7 +86,7 @@ Module ISP_console3c1
             c = Chr(highbyte + 48)
         End If
         hexstring = c
-        highbyte = hexw And (16 - 1)
+        highbyte = hexw And 15
         If highbyte > 9 Then
             c = Chr(highbyte + 55)
         Else
@@ -100,8 +94,7 @@ Module ISP_console3c1
         End If
         hexstring = hexstring & c
 
-        ret = hexstring
-        Return ret
+        Return hexstring
     End Function
     Private Sub delay(ByVal w As Integer)
         Dim ztdt As Date = Date.Now
@@ -111,15 +104,13 @@ Module ISP_console3c1
         ' ms. The loop keeps a core busy the whole time.
         Do
             ztdt = Date.Now
-        Loop Until ztdt.Ticks - zt > w * 10000
+        Loop Until ztdt.Ticks - zt > w * TimeSpan.TicksPerMillisecond
     End Sub
     Private Function GetAktController() As String
         'liefert typ des aktuellen Controllers
         'Wert vom Controller abholen
         Dim idstring As String = "--- keine ---"
         Dim id As String
-        Dim id1 As Char
-        Dim ret As String
         Dim serstring As String
 
         ' A serial error or a ReadChar timeout jumps to Abbruch and leaves mcuident and mcutyp as
@@ -127,13 +118,11 @@ Module ISP_console3c1
         On Error GoTo Abbruch
 
         serstring = "8"
-        id = ""
 
         ' Command "8" makes the programmer return two ID characters. The "4" sent after it resets
         ' the target, so every identification also restarts the chip.
         serialPort1.Write(serstring.ToCharArray, 0, 1)
-        id1 = ChrW(serialPort1.ReadChar())
-        id = id1
+        id = ChrW(serialPort1.ReadChar())
         id = id & ChrW(serialPort1.ReadChar())
 
         serstring = "4"
@@ -151,7 +140,7 @@ Module ISP_console3c1
         Return idstring
 Abbruch:
         writeln("Fehler in RS-232: COM Port nicht verbunden oder nicht vorhanden")
-        Return ret
+        Return Nothing
     End Function
     Private Sub SeparateString(ByVal s As String, ByVal visable As Boolean)
 
@@ -163,7 +152,6 @@ Abbruch:
         '          mcutyp ist Typ des Targetcontrollers
 
         Dim wert As Integer
-        Dim wert1 As Integer
         Dim hexstring As String = ""
         Dim rechcheck As String
         Dim check1 As Byte
@@ -195,8 +183,7 @@ Abbruch:
                         asciistring = asciistring & "."
                     End If
                 End If
-                wert1 = check1
-                check1 = Val(wert + wert1 And 255)
+                check1 = wert + check1 And 255
             Next i
             check1 = Not check1
             ' The checksum is the two's complement of the byte sum. A sum of 0 gives Not = 255 and
@@ -235,7 +222,7 @@ Abbruch:
         Dim wert1 As Char
         Dim wert2 As Char
         Dim readingdone As Boolean
-        Dim bytesgelescn As Integer 'soviel bytes vom HEX-File wurden gelesen
+        Dim bytesgelesen As Integer 'soviel bytes vom HEX-File wurden gelesen
         Dim tp As Double 'Zeitpunkt
         Dim flashzeit As Decimal
         Dim tdauer As String
@@ -246,10 +233,9 @@ Abbruch:
 
 
         Dim binary As System.IO.Stream = Nothing
-        Dim s9 As Integer = 11
 
         readingdone = False      'Notifikation für fertiges Lesen der HEX-Datei
-        bytesgelescn = 0
+        bytesgelesen = 0
         bytesgeflasht = 0
         tp = 0
         flashfehler = 0
@@ -299,8 +285,6 @@ Abbruch:
             If aktfilename <> "" Then
                 sr = System.IO.File.OpenText(aktfilename)
                 Using sr
-                    rs232_string = serialPort1.PortName
-
                     serialPort1.ReceivedBytesThreshold = 10
                     serialPort1.ReadTimeout = 2500
 
@@ -568,7 +552,6 @@ Dateifehler:
         Dim cpucodeanz As Integer
         Dim startadress As String
         Dim endadress As String
-        Dim maxanzahl As String
         ' The values set below are last flash addresses, not sizes; for example, AT89S51/S52 ends
         ' at 8191 (1FFFh). An unrecognised chip leaves 0, so only address 0 is read.
         Dim maxcodesize As Integer
@@ -591,7 +574,6 @@ Dateifehler:
 
         startadress = gethexword(readstartadress)
         endadress = gethexword(readendadress)
-        maxanzahl = gethexword(maxcodesize)
         writeln("Startadresse         : " & startadress + "h")
         writeln("Endadresse           : " & endadress + "h")
         writeln("Lese Microcontroller... " & vbCrLf)
@@ -620,12 +602,12 @@ Dateifehler:
         serialPort1.Write(ser.ToCharArray, 0, 1)
         delay(DTime_hi)
         'start- und endadresse eintragen
-        serialPort1.Write(maxanzahl.Substring(0, 2))
+        serialPort1.Write(endadress.Substring(0, 2))
         delay(DTime_med)
         id1 = serialPort1.ReadChar()
         id1 = serialPort1.ReadChar()
         delay(DTime_med)
-        serialPort1.Write(maxanzahl.Substring(2, 2))
+        serialPort1.Write(endadress.Substring(2, 2))
         id1 = serialPort1.ReadChar()
         id1 = serialPort1.ReadChar()
         delay(DTime_med)
@@ -659,7 +641,7 @@ Dateifehler:
                 progressbar1.value = cpucodeanz
                 progressbar1.showvalue()
             End If
-            If Date.Now.Ticks - empfangszeit > serialPort1.ReadTimeout * 10000 Then Throw New TimeoutException()
+            If Date.Now.Ticks - empfangszeit > serialPort1.ReadTimeout * TimeSpan.TicksPerMillisecond Then Throw New TimeoutException()
 
         Loop
 
@@ -676,7 +658,6 @@ Dateifehler:
     Private Sub readcontroller_verifymode()
         'Aktion:    liest den Micro aus und vergleicht den Inhalt mit binarray.
         Dim adr_i As Integer
-        Dim anz As Integer
         Dim id1 As Byte
         Dim wert1 As Integer
         Dim cpucodeanz As Integer
@@ -758,15 +739,13 @@ Dateifehler:
                 progressbar1.value = cpucodeanz
                 progressbar1.showvalue()
             End If
-            If Date.Now.Ticks - empfangszeit > serialPort1.ReadTimeout * 10000 Then Throw New TimeoutException()
+            If Date.Now.Ticks - empfangszeit > serialPort1.ReadTimeout * TimeSpan.TicksPerMillisecond Then Throw New TimeoutException()
         Loop
 
         serialPort1.Read(chararray, 0, cpucodeanz)
 
 
         pufferstring = ""
-
-        anz = 0
 
         For adr_i = 0 To highestadress
             wert1 = Val("&h" & chararray(adr_i * 2) & chararray(adr_i * 2 + 1))
@@ -804,7 +783,6 @@ Dateifehler:
         Dim w2 As String
         Dim h2 As Byte
         Dim h1 As Integer
-        Dim h3 As Integer
         Dim rechcheck As String
         Dim i4 As Integer
 
@@ -843,10 +821,9 @@ Dateifehler:
 
             h1 = Val("&h" & chararray(i4) & chararray(i4 + 1))
 
-            ' h3 alte checksumme, h1 aktuell, h2 akt. checksumme
+            ' h1 aktuell, h2 akt. checksumme
 
-            h3 = h2
-            h2 = Val(h1 + h3 And 255)
+            h2 = h1 + h2 And 255
 
             ' zähl:
 
@@ -864,12 +841,11 @@ Dateifehler:
                 Do Until w2.Length >= 2 'Längenstring zweistellig machen
                     w2 = "0" + w2
                 Loop
-                h3 = h2
                 ' Adds the length and the low and high address bytes to the data sum. And binds
                 ' weaker than +, so the And 255 applies to the whole sum, and type 00 adds
                 ' nothing. Example: 16 bytes of FF at 0010h give a data sum of F0h; F0h + 10h +
                 ' 10h = 110h, which masks to 10h; Not gives EFh, so the checksum is F0h.
-                h2 = Val(anzzeichen + akcharadr + (akcharadr \ 256) + h3 And 255)
+                h2 = anzzeichen + akcharadr + (akcharadr \ 256) + h2 And 255
                 ' akcharadr holds the start address of the record being filled, so it may move on
                 ' only after that record's checksum is computed.
                 akcharadr = startadr ' nextline..
@@ -910,8 +886,7 @@ Dateifehler:
             Do Until w2.Length >= 2 'Längenstring zweistellig machen
                 w2 = "0" + w2
             Loop
-            h3 = h2
-            h2 = Val(anzzeichen + akcharadr + (akcharadr \ 256) + h3 And 255)
+            h2 = anzzeichen + akcharadr + (akcharadr \ 256) + h2 And 255
             h2 = Not h2
             If h2 = 255 Then ' checksumme ermitteln
                 rechcheck = "00"
@@ -927,12 +902,6 @@ Dateifehler:
 
         ' Endrecord anhängen: immer! 
         intelhexstring = intelhexstring + ":00000001FF"
-        h2 = Val(h1 + h3 And 255)
-        If h2 = 255 Then ' checksumme ermitteln
-            rechcheck = "00"
-        Else
-            rechcheck = dez2hex(h2 + 1)
-        End If
 
     End Sub
     Private Sub writehexfile()
