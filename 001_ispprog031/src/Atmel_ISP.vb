@@ -170,7 +170,7 @@ fehler:
         StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
-    Private Sub COM4ToolStripMenuItem_Click_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles COM4ToolStripMenuItem.Click
+    Private Sub COM4ToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles COM4ToolStripMenuItem.Click
         On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM4 - " & baudstring & " Baud - 8 Bit - Parity none"
@@ -183,7 +183,7 @@ fehler:
         StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
-    Private Sub COM3ToolStripMenuItem_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM3ToolStripMenuItem.Click
+    Private Sub COM3ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM3ToolStripMenuItem.Click
         On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM3 - " & baudstring & " Baud - 8 Bit - Parity none"
@@ -196,7 +196,7 @@ fehler:
         StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
-    Private Sub COM2ToolStripMenuItem_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM2ToolStripMenuItem.Click
+    Private Sub COM2ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM2ToolStripMenuItem.Click
         On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM2 - " & baudstring & " Baud - 8 Bit - Parity none"
@@ -209,7 +209,7 @@ fehler:
         StatusMeldung("Fehler in RS-232:", "COM Port nicht verbunden oder nicht vorhanden", "RS-232")
     End Sub
 
-    Private Sub COM1ToolStripMenuItem_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM1ToolStripMenuItem.Click
+    Private Sub COM1ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles COM1ToolStripMenuItem.Click
         On Error GoTo fehler
         SerialPort1.Close()
         ComStatus.Text = " COM1 - " & baudstring & " Baud - 8 Bit - Parity none"
@@ -567,7 +567,7 @@ fehler:     ' fehlerbehandlung
         Dim wert2 As Integer
         Dim zeilenstart As String
         Dim zeilenstring As String = ""
-        Dim zeilenzaeler As String
+        Dim zeilenzaehler As String
         Dim zeilencheck As String
         Dim tmp As Integer
 
@@ -596,9 +596,9 @@ fehler:     ' fehlerbehandlung
             adresszaehler += 1
             adresse += 1
             If (adresszaehler = 16) Then
-                zeilenzaeler = Hex(adresszaehler)
-                Do While (zeilenzaeler.Length < 2)
-                    zeilenzaeler = "0" & zeilenzaeler
+                zeilenzaehler = Hex(adresszaehler)
+                Do While (zeilenzaehler.Length < 2)
+                    zeilenzaehler = "0" & zeilenzaehler
                 Loop
 
                 ' The record checksum covers the count, both address bytes and the data; type 00
@@ -614,7 +614,7 @@ fehler:     ' fehlerbehandlung
                     puff2 = dez2hex(CByte(hbyte + 1))
                 End If
                 ' Record layout: ":" count address "00" data checksum, ending in CR LF.
-                zeilenstring = ":" & zeilenzaeler & zeilenstart & "00" & zeilencheck & puff2 & vbCrLf
+                zeilenstring = ":" & zeilenzaehler & zeilenstart & "00" & zeilencheck & puff2 & vbCrLf
 
                 intelhexstring = intelhexstring + zeilenstring
                 zeilenstring = ""
@@ -634,9 +634,9 @@ fehler:     ' fehlerbehandlung
 
         ' Emits a last, shorter record when the byte count is not a multiple of 16.
         If (zeilencheck <> "") Then
-            zeilenzaeler = Hex(adresszaehler)
-            Do While (zeilenzaeler.Length < 2)
-                zeilenzaeler = "0" & zeilenzaeler
+            zeilenzaehler = Hex(adresszaehler)
+            Do While (zeilenzaehler.Length < 2)
+                zeilenzaehler = "0" & zeilenzaehler
             Loop
             hbyte = CByte((adresszaehler + (baseadr \ 256) + (baseadr And 255) + hbyte) And 255)  ' check summe
             hbyte = Not hbyte ' check summe not
@@ -645,7 +645,7 @@ fehler:     ' fehlerbehandlung
             Else
                 puff2 = dez2hex(CByte(hbyte + 1))
             End If
-            zeilenstring = ":" & zeilenzaeler & zeilenstart & "00" & zeilencheck & puff2 & vbCrLf
+            zeilenstring = ":" & zeilenzaehler & zeilenstart & "00" & zeilencheck & puff2 & vbCrLf
 
             intelhexstring = intelhexstring + zeilenstring
 
